@@ -708,7 +708,7 @@ Friend Class Form
             ' msdn.microsoft.com/en-us/library/ms647620(VS.85).aspx
             <DllImport("user32.dll", EntryPoint:="RemoveMenu")>
             Friend Shared Function RemoveMenu(ByVal hMenu As IntPtr,
-                                              ByVal uPosition As UInt32,
+                                              ByVal uPosition As Int32,
                                               ByVal uFlags As MFStyle) As Boolean
             End Function
 
@@ -744,14 +744,14 @@ Friend Class Form
             ' msdn.microsoft.com/en-us/library/ms647578(VS.85).aspx
             <DllImport("user32.dll", EntryPoint:="CheckMenuItem")>
             Friend Shared Function CheckMenuItem(ByVal hMenu As IntPtr,
-                                                 ByVal uIDCheckItem As UInt32,
+                                                 ByVal uIDCheckItem As Int32,
                                                  ByVal uCheck As MFStyle) As UInt32
             End Function
 
             ' enables, disables or grays a menu item
             <DllImport("user32.dll", EntryPoint:="EnableMenuItem")>
             Friend Shared Function EnableMenuItem(ByVal hMenu As IntPtr,
-                                                  ByVal wIDEnableItem As UInt32,
+                                                  ByVal wIDEnableItem As Int32,
                                                   ByVal wEnable As MFStyle) As IntPtr
             End Function
 

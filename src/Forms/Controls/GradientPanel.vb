@@ -29,6 +29,37 @@ Namespace Forms.Controls
         Public Event Button2Clicked(ByVal sender As Object, ByVal e As EventArgs)
         Public Event Button3Clicked(ByVal sender As Object, ByVal e As EventArgs)
 
+        ''' <summary>
+        ''' Sets the values that the DefaultValue attributes name where no field initialiser does.
+        ''' </summary>
+        Public Sub New()
+            InitializeComponent()
+            _startColor = Color.White
+            _middleColor = SystemColors.ScrollBar
+            _endColor = Color.FromArgb(230, 230, 230)
+            _highlightColor = Color.White
+            _highlightAlpha = 200
+            _highlightBottom = 4
+            _overlayColour = Color.White
+            _textShadowColor = Color.Black
+            _textColor = Color.Black
+            _text = ""
+            _flatStyle = FlatStyle.Standard
+            _titleColor = SystemColors.ControlText
+            _titleFont = New Font("Arial", 8.25!)
+            _title = ""
+            _body = ""
+            _borderHighlight = SystemColors.ControlDark
+            _borderLowlight = SystemColors.ControlLightLight
+            _button1Text = ""
+            _button2Text = ""
+            _button3Text = ""
+            _borderColor = Color.Black
+            positionsVista = New Single() {0.0!, 0.3!, 0.5!, 0.7!, 1.0!}
+            positionsMse = New Single() {0.0!, 0.45!, 0.5!, 0.55!, 1.0!}
+            AddHandler Me.Resize, AddressOf GradientPanel_Resize
+        End Sub
+
 #Region "Vars"
 
         <DefaultValue(False), Category(""), Description(""), Browsable(True)> _
@@ -751,8 +782,7 @@ Namespace Forms.Controls
                 End If
             End If
 
-            ' _title and _body start as Nothing, so .Length throws unless both are assigned before
-            ' the first paint.
+            ' Assigning Nothing to Title makes .Length throw at the next paint.
             If _title.Length > 0 Then
                 TextRenderer.DrawText(e.Graphics, _title, Me.TitleFont, _titleBodyOffset, _titleColor, TextFormatFlags.SingleLine)
             End If

@@ -47,6 +47,18 @@ Partial Public Class ListView
     Public Event ItemHover As ItemHoverEventHandler
 
     ''' <summary>
+    ''' Sets the values that the DefaultValue attributes name.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+        tmrSelectedIndexChanged = New Timer(Me.components)
+        _autoEnhance = True
+        DoubleBuffered = True
+        _processKeyPresses = True
+        _selectedIndexFix = True
+    End Sub
+
+    ''' <summary>
     ''' Do not use - this is used to override the selectedIndex behavior.
     ''' </summary>
     Private WithEvents tmrSelectedIndexChanged As Timer
@@ -193,12 +205,11 @@ Partial Public Class ListView
         ' With no columns there is nothing to size and nothing is done.
         If Me.Columns.Count > 0 Then
 
-            ' Redrawing is suspended so the two width changes paint only once.
-            Me.BeginUpdate()
             ' -2 asks the control to stretch the last column to fill the remaining client width.
             ' The padding is then subtracted, so with the default of 5 a fill width of 300 becomes
-            ' 295.
+            ' 295. Mono works out the fill width only while updates are not suspended.
             Me.Columns(Me.Columns.Count - 1).Width = -2
+            Me.BeginUpdate()
             Me.Columns(Me.Columns.Count - 1).Width -= negativePadding
             Me.EndUpdate()
         End If
