@@ -267,6 +267,7 @@ Partial Public Class ListView
         ' A zero interval turns hover tracking off completely.
         If Me.ItemHoverInterval <> 0 AndAlso Not DesignMode Then
             lastMousePos = e.Location
+            tmrItemHover.Interval = Me.ItemHoverInterval
             ' Disabling and then re-enabling restarts the countdown, so the tick fires only after
             ' the mouse has stayed still for a whole interval.
             tmrItemHover.Enabled = False
@@ -731,6 +732,39 @@ Partial Public Class ListView
         End Set
     End Property
     Private _dragDropItemReordering As Boolean
+
+    Private Sub ListView_ItemDrag(sender As Object, e As ItemDragEventArgs) Handles Me.ItemDrag
+        If _dragDropItemReordering Then
+            DoDragDrop(e.Item, DragDropEffects.Move)
+        End If
+    End Sub
+
+    Private Sub ListView_DragOver(sender As Object, e As DragEventArgs) Handles Me.DragEnter, Me.DragOver
+        If _dragDropItemReordering AndAlso e.Data.GetDataPresent(GetType(ListViewItem)) Then
+            e.Effect = DragDropEffects.Move
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The dragged item takes the place of the item it is dropped on, which moves one row towards
+    ''' where the dragged item came from.
+    ''' </summary>
+    Private Sub ListView_DragDrop(sender As Object, e As DragEventArgs) Handles Me.DragDrop
+        If Not _dragDropItemReordering OrElse Not e.Data.GetDataPresent(GetType(ListViewItem)) Then
+            Exit Sub
+        End If
+
+        Dim item As ListViewItem = DirectCast(e.Data.GetData(GetType(ListViewItem)), ListViewItem)
+        Dim dropPoint As Point = PointToClient(New Point(e.X, e.Y))
+        Dim target As ListViewItem = GetItemAt(dropPoint.X, dropPoint.Y)
+        If target Is Nothing OrElse target Is item OrElse item.ListView IsNot Me Then
+            Exit Sub
+        End If
+
+        Dim index As Integer = target.Index
+        Items.Remove(item)
+        Items.Insert(index, item)
+    End Sub
 
 
 End Class
