@@ -81,6 +81,23 @@ Public Class GradientPanelTests
       Assert.True(last.B > 200 AndAlso last.R < 60, last.ToString())
     End Using
   End Sub
+
+  <Fact>
+  Public Sub TitleAndBodySetToNothingAreClearedAndStillPaint()
+    Dim panel As New Forms.Controls.GradientPanel With {.Title = Nothing, .Body = Nothing}
+    Using bitmap As New Bitmap(238, 38)
+      panel.DrawToBitmap(bitmap, New Rectangle(0, 0, 238, 38))
+    End Using
+    Assert.Equal("", panel.Body)
+  End Sub
+
+  <Fact>
+  Public Sub DisposingThePanelReleasesItsTitleFont()
+    Dim panel As New Forms.Controls.GradientPanel
+    Dim font As Font = panel.TitleFont
+    panel.Dispose()
+    Assert.Throws(Of ArgumentException)(Function() font.GetHeight())
+  End Sub
 End Class
 
 Public Class ListViewTests

@@ -12,8 +12,8 @@ Partial Class GradientPanel
     Private components As System.ComponentModel.IContainer
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        If disposing AndAlso components IsNot Nothing Then
-            components.Dispose()
+        If disposing Then
+            If components IsNot Nothing Then components.Dispose()
             Me.TitleFont.Dispose()
             If gradientBackground IsNot Nothing Then gradientBackground.Dispose()
             If gradientHighlight IsNot Nothing Then gradientHighlight.Dispose()

@@ -458,8 +458,8 @@ Namespace Forms.Controls
             End Get
             Set(ByVal value As String)
                 ' A "|" in the value becomes a line break, so a single designer string can hold
-                ' several lines. Assigning Nothing throws, because Replace is called on it.
-                _body = value.Replace("|", vbCrLf)
+                ' several lines. Nothing clears the body.
+                _body = If(value, "").Replace("|", vbCrLf)
                 Me.Invalidate()
             End Set
         End Property
@@ -545,9 +545,8 @@ Namespace Forms.Controls
             End Get
             Set(ByVal value As Color)
                 _borderHighlight = value
-                ' This repaints only under Single3D. Under DoubleSolid, which also uses this
-                ' colour, the change appears at the next repaint.
-                If _borderStyle = BorderFlags.Single3D Then Me.Invalidate()
+                ' Only Single3D and DoubleSolid draw with this colour, so only they repaint.
+                If _borderStyle = BorderFlags.Single3D OrElse _borderStyle = BorderFlags.DoubleSolid Then Me.Invalidate()
             End Set
         End Property
 
@@ -560,7 +559,7 @@ Namespace Forms.Controls
             End Get
             Set(ByVal value As Color)
                 _borderLowlight = value
-                If _borderStyle = BorderFlags.Single3D Then Me.Invalidate()
+                If _borderStyle = BorderFlags.Single3D OrElse _borderStyle = BorderFlags.DoubleSolid Then Me.Invalidate()
             End Set
         End Property
 
@@ -782,8 +781,7 @@ Namespace Forms.Controls
                 End If
             End If
 
-            ' Assigning Nothing to Title makes .Length throw at the next paint.
-            If _title.Length > 0 Then
+            If Not _title Is Nothing AndAlso _title.Length > 0 Then
                 TextRenderer.DrawText(e.Graphics, _title, Me.TitleFont, _titleBodyOffset, _titleColor, TextFormatFlags.SingleLine)
             End If
 
@@ -831,7 +829,9 @@ Namespace Forms.Controls
             If _overlayAlpha > 0 Then
                 ' The overlay comes after everything except the borders and tints all of it.
                 ' OverlayAlpha must not exceed 255, or FromArgb throws.
-                e.Graphics.FillRectangle(New SolidBrush(System.Drawing.Color.FromArgb(_overlayAlpha, _overlayColour)), 0, 0, Width, Height)
+                Using overlay As New SolidBrush(System.Drawing.Color.FromArgb(_overlayAlpha, _overlayColour))
+                    e.Graphics.FillRectangle(overlay, 0, 0, Width, Height)
+                End Using
             End If
 
             'Border around panel
@@ -839,24 +839,30 @@ Namespace Forms.Controls
                 Case BorderFlags.SingleSolid
                     ' DrawRectangle outlines Width and Height plus one pixel, so Width - 1 by
                     ' Height - 1 keeps the line on the last visible column and row.
-                    e.Graphics.DrawRectangle(New Pen(_borderColor), 0, 0, Width - 1, Height - 1)
+                    Using border As New Pen(_borderColor)
+                        e.Graphics.DrawRectangle(border, 0, 0, Width - 1, Height - 1)
+                    End Using
                 Case BorderFlags.DoubleSolid
-                    e.Graphics.DrawRectangle(New Pen(_borderHighlight), 0, 0, Width - 1, Height - 1)
-                    ' The inner frame is inset 1 px on every side, and its size shrinks by 2 to
-                    ' match.
-                    e.Graphics.DrawRectangle(New Pen(_borderLowlight), 1, 1, Width - 3, Height - 3)
+                    Using highlight As New Pen(_borderHighlight), lowlight As New Pen(_borderLowlight)
+                        e.Graphics.DrawRectangle(highlight, 0, 0, Width - 1, Height - 1)
+                        ' The inner frame is inset 1 px on every side, and its size shrinks by 2 to
+                        ' match.
+                        e.Graphics.DrawRectangle(lowlight, 1, 1, Width - 3, Height - 3)
+                    End Using
                 Case BorderFlags.SingleDash
                     ControlPaint.DrawBorder(e.Graphics, New Rectangle(0, 0, Width, Height), _borderColor, ButtonBorderStyle.Dashed)
                 Case BorderFlags.SingleDotted
                     ControlPaint.DrawBorder(e.Graphics, New Rectangle(0, 0, Width, Height), _borderColor, ButtonBorderStyle.Dotted)
                 Case BorderFlags.Single3D
-                    e.Graphics.DrawLine(New Pen(_borderHighlight), 0, 0, Width - 1, 0)
-                    ' The right and bottom edges use the lowlight colour and the top and left the
-                    ' highlight. The vertical lines stop at Height - 2 so they do not overdraw the
-                    ' bottom line.
-                    e.Graphics.DrawLine(New Pen(_borderLowlight), Width - 1, 0, Width - 1, Height - 2)
-                    e.Graphics.DrawLine(New Pen(_borderLowlight), 0, Height - 1, Width - 1, Height - 1)
-                    e.Graphics.DrawLine(New Pen(_borderHighlight), 0, 0, 0, Height - 2)
+                    Using highlight As New Pen(_borderHighlight), lowlight As New Pen(_borderLowlight)
+                        e.Graphics.DrawLine(highlight, 0, 0, Width - 1, 0)
+                        ' The right and bottom edges use the lowlight colour and the top and left the
+                        ' highlight. The vertical lines stop at Height - 2 so they do not overdraw the
+                        ' bottom line.
+                        e.Graphics.DrawLine(lowlight, Width - 1, 0, Width - 1, Height - 2)
+                        e.Graphics.DrawLine(lowlight, 0, Height - 1, Width - 1, Height - 1)
+                        e.Graphics.DrawLine(highlight, 0, 0, 0, Height - 2)
+                    End Using
             End Select
 
             'BorderStyle Offset since 3D borders add thickness
