@@ -121,6 +121,8 @@ Public Class ListViewTests
     Assert.Same(keyed, list.GetOrCreateGroup("Another label", "Other"))
     Assert.Equal({"Files", "other"}, list.Groups.Cast(Of ListViewGroup).Select(Function(g) g.Name).ToArray())
     Assert.Throws(Of ArgumentNullException)(Function() list.GetOrCreateGroup("", ""))
+    list.Groups.Insert(0, New ListViewGroup("Header only"))
+    Assert.Same(files, list.GetOrCreateGroup("files"))
   End Sub
 
   <Fact>

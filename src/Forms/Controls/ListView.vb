@@ -238,7 +238,8 @@ Partial Public Class ListView
         For Each existingGroup As ListViewGroup In Me.Groups
             ' Matching compares lower-cased names, so "Files" and "files" return the same group.
             ' labelAlignment is applied only to a newly created group, never to an existing one.
-            If existingGroup.Name.ToLower() = groupKey.ToLower() Then
+            ' A group made with a header alone has no Name and never matches.
+            If existingGroup.Name IsNot Nothing AndAlso existingGroup.Name.ToLower() = groupKey.ToLower() Then
                 ' found match, return it
                 Return existingGroup
             End If
@@ -356,9 +357,11 @@ Partial Public Class ListView
         Dim lvg As New LVGROUP()
 
         ' cbSize must be set before sending, and mask limits the control to reading the state
-        ' field only.
+        ' fields only. stateMask names every state bit, so the group takes exactly state and
+        ' Normal clears them all.
         lvg.cbSize = Marshal.SizeOf(lvg)
         lvg.state = state
+        lvg.stateMask = &HFF
         lvg.mask = ListViewGroupMask.State
         ' The control addresses groups by the ID that wParam carries. When reflection yields no
         ' ID, the position in Groups is sent instead.
@@ -645,9 +648,8 @@ Partial Public Class ListView
 
         Dim lvg As New LVGROUP()
         lvg.cbSize = Marshal.SizeOf(lvg)
-        lvg.mask = mask
-        ' uAlign is filled in for both masks, but with mask limited to Header or Footer the
-        ' alignment bits are not flagged for the control to read.
+        ' Align is added to the mask so that the control reads uAlign as well as the text.
+        lvg.mask = mask Or ListViewGroupMask.Align
         lvg.uAlign = CUInt(align)
         Select Case mask
             Case ListViewGroupMask.Footer
