@@ -50,6 +50,10 @@ Friend Class Form
         ''' targets this handle.
         ''' </summary>
         Private _systemMenuHandle As IntPtr
+        ''' <summary>
+        ''' The submenu handle of each item inserted as a popup, which is that entry's command ID.
+        ''' </summary>
+        Private _popupMenus As New Dictionary(Of ToolStripItem, IntPtr)
 
         ' Properties
         Friend ReadOnly Property IsAttached As Boolean
@@ -342,6 +346,7 @@ Friend Class Form
                         Else
                             ' Create child menu
                             Dim popupMenu As IntPtr = SystemMenu.UnsafeNativeMethods.CreatePopupMenu()
+                            _popupMenus(item) = popupMenu
                             ' Starts at 0 and advances for every dropdown entry, including skipped
                             ' non-menu items, so positions follow the dropdown's own indexes.
                             Dim subItemIndex As Integer
@@ -431,8 +436,9 @@ Friend Class Form
         End Sub
 
         Private Sub RemoveMenuStrip()
-            ' Walks the strip as it is now and removes each top-level entry by its hash code. An
-            ' item added after Attach has no native entry, so its removal finds nothing.
+            ' Walks the strip as it is now and removes each top-level entry by its hash code, or a
+            ' popup by its submenu handle. An item added after Attach has no native entry, so its
+            ' removal finds nothing.
             For Each item As ToolStripItem In _contextMenuStrip.Items
                 ' Remove STIs which are a separator
                 If TypeOf (item) Is ToolStripSeparator Then
@@ -447,13 +453,20 @@ Friend Class Form
                     ' Detach event handlers
                     RemoveHandler DirectCast(item, ToolStripMenuItem).CheckedChanged, AddressOf MenuItemCheckChanged
                     RemoveHandler DirectCast(item, ToolStripMenuItem).EnabledChanged, AddressOf MenuItemEnabledChanged
+                    For Each subItem As ToolStripItem In DirectCast(item, ToolStripMenuItem).DropDownItems
+                        If TypeOf (subItem) Is ToolStripMenuItem Then
+                            RemoveHandler DirectCast(subItem, ToolStripMenuItem).CheckedChanged, AddressOf MenuItemCheckChanged
+                            RemoveHandler DirectCast(subItem, ToolStripMenuItem).EnabledChanged, AddressOf MenuItemEnabledChanged
+                        End If
+                    Next
 
 
                     SystemMenu.UnsafeNativeMethods.RemoveMenu(_systemMenuHandle,
-                                           item.GetHashCode,
+                                           If(_popupMenus.ContainsKey(item), _popupMenus(item).ToInt32(), item.GetHashCode),
                                            MFStyle.MF_BYCOMMAND)
                 End If
             Next
+            _popupMenus.Clear()
 
             Me._isAttached = False
         End Sub
