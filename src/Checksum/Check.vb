@@ -224,6 +224,7 @@ Namespace Checksum
       Try
         reader = IO.File.OpenText(fileName)
       Catch ex As Exception
+        System.Windows.Forms.MessageBox.Show("There was an error opening the checksum file." & vbCrLf & vbCrLf & "    Error: " & ex.Message, "Checking Aborted", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
         Exit Sub
       End Try
 
@@ -235,6 +236,7 @@ Namespace Checksum
           buffer = reader.ReadLine
         Catch ex As Exception
           System.Windows.Forms.MessageBox.Show("There was an error reading the checksum file." & vbCrLf & vbCrLf & "    Error: " & ex.Message, "Checking Aborted", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
+          reader.Close()
           Exit Sub
         End Try
 
@@ -355,9 +357,9 @@ Namespace Checksum
 
       Common.Gui.SetState(False)
 
-      ' Closes only when at least one file passed and none failed or went missing. A stopped run
-      ' returns before reaching this point.
-      If Common.Gui.AutoCloseOnSuccess AndAlso ResultInvalids = 0 AndAlso ResultMissing = 0 AndAlso ResultValids > 0 Then
+      ' Closes only when at least one file passed and none failed or went missing, and the run was
+      ' not stopped, even during its last file.
+      If Common.Gui.AutoCloseOnSuccess AndAlso Not StopChecking AndAlso ResultInvalids = 0 AndAlso ResultMissing = 0 AndAlso ResultValids > 0 Then
         Common.Gui.AutoClose()
       End If
     End Sub
