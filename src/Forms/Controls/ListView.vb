@@ -323,12 +323,12 @@ Partial Public Class ListView
         If listviewGroupType IsNot Nothing Then
             ' ID is a non-public instance property of ListViewGroup, so it can only be reached
             ' through reflection.
-            Dim id As PropertyInfo = listviewGroupType.GetProperty("ID", BindingFlags.NonPublic Or BindingFlags.Instance)
-            If id IsNot Nothing Then
-                Dim count As Object
-                count = id.GetValue(listviewGroup, Nothing)
-                If count IsNot Nothing Then
-                    groupId = CType(count, Integer?)
+            Dim idProperty As PropertyInfo = listviewGroupType.GetProperty("ID", BindingFlags.NonPublic Or BindingFlags.Instance)
+            If idProperty IsNot Nothing Then
+                Dim value As Object
+                value = idProperty.GetValue(listviewGroup, Nothing)
+                If value IsNot Nothing Then
+                    groupId = CType(value, Integer?)
                 End If
             End If
         End If
