@@ -413,18 +413,18 @@ Friend Class Form
 
                         ' If this menu item is supposed to be checked
                         ' mark it checked.
-                        If DirectCast(item, ToolStripMenuItem).Checked Then
+                        If .Checked Then
                             SystemMenu.UnsafeNativeMethods.CheckMenuItem(_systemMenuHandle, item.GetHashCode, MFStyle.MF_CHECKED)
                         End If
                         ' If checked status changes after being inserted
                         ' change the menu in _systemMenuHandle accordingly
                         ' (via MenuItemCheckChanged event
-                        AddHandler DirectCast(item, ToolStripMenuItem).CheckedChanged, AddressOf MenuItemCheckChanged
+                        AddHandler .CheckedChanged, AddressOf MenuItemCheckChanged
 
                         ' If enabled status changes after being inserted,
                         ' change the menu in _systemMenuHandle accordingly
                         ' (via MenuItemEnabledChanged event
-                        AddHandler DirectCast(item, ToolStripMenuItem).EnabledChanged, AddressOf MenuItemEnabledChanged
+                        AddHandler .EnabledChanged, AddressOf MenuItemEnabledChanged
 
                         ' Keep track of how many items are in the window
                         currentIndex += 1
